@@ -96,13 +96,13 @@ Namespace ASP
 
         Private Sub RenderStyleCodeBlock(ByVal output As HtmlTextWriter, ByVal parameterContainer As Control)
             ' Writes two slices of the page's UTF-8 string resource, each given as an offset and a
-            ' length, with the sprite URL written between them. The slices are contiguous: 0 + 348
-            ' = 348, and 348 + 440 = 788, which is where RenderRadCodeBlock1 starts reading.
-            Me.WriteUTF8ResourceString(output, 0, 348, True)
+            ' length, with the sprite URL written between them. The slices are contiguous: 0 + 256
+            ' = 256, and 256 + 85 = 341, which is where RenderRadCodeBlock1 starts reading.
+            Me.WriteUTF8ResourceString(output, 0, 256, True)
             ' The sprite URL is worked out at render time from the Telerik assembly. It is the
             ' only part of this style block that is not fixed text.
             output.Write(Telerik.Web.SkinRegistrar.GetWebResourceUrl(Me.Page, GetType(Telerik.Web.UI.RadGrid), "Telerik.Web.UI.Skins.Metro.Common.radActionsSprite.png"))
-            Me.WriteUTF8ResourceString(output, 348, 440, True)
+            Me.WriteUTF8ResourceString(output, 256, 85, True)
         End Sub
 
         <DebuggerNonUserCode()>
@@ -115,14 +115,14 @@ Namespace ASP
         End Function
 
         Private Sub RenderRadCodeBlock1(ByVal output As HtmlTextWriter, ByVal parameterContainer As Control)
-            ' Continues from offset 788 for 2225 bytes. 788 + 2225 = 3013, which is exactly where
+            ' Continues from offset 341 for 76 bytes. 341 + 76 = 417, which is exactly where
             ' the second slice begins, so the ClientID written between the two slices is the only
             ' run-time value in this script block.
-            Me.WriteUTF8ResourceString(output, 788, 2225, True)
+            Me.WriteUTF8ResourceString(output, 341, 76, True)
             ' This ClientID becomes the script's ajaxManagerId. Requests sent through it use the
             ' RadAjaxManager1 setting, which refreshes the grid and both licence labels.
             output.Write(RadAjaxManager1.ClientID)
-            Me.WriteUTF8ResourceString(output, 3013, 2955, True)
+            Me.WriteUTF8ResourceString(output, 417, 357, True)
         End Sub
 
         <DebuggerNonUserCode()>
