@@ -1,0 +1,97 @@
+Imports System.Configuration
+Imports System.Data
+Imports System.Web
+
+Namespace Passwordstate
+
+    ''' <summary>
+    ''' The user accounts that may sign in.
+    ''' </summary>
+    Public Class User
+
+        ''' <summary>
+        ''' Every account, with the grid's columns and data keys, in a table named UserAccounts. The
+        ''' page passes an empty Filter, and it has no behaviour here.
+        ''' </summary>
+        Public Shared Function QueryUsers(ByVal Filter As String) As DataTable
+
+            Dim Users As New DataTable("UserAccounts")
+
+            Try
+
+                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection.Open()
+
+                Dim SQLQuery As String = "SELECT UserID, FirstName, Surname, SiteLocation, EmailAddress, Department, Office, "
+                SQLQuery += "LastLoginDate, DateCreated, UAPAcceptedOn, Enabled, ExpiryType, ExpiryDate "
+                SQLQuery += "FROM [UserAccounts] ORDER BY UserID"
+
+                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                Dim objDataAdapter As New OleDbDataAdapter(objOleDbCommand)
+                objDataAdapter.Fill(Users)
+                objDataAdapter.Dispose()
+                objOleDbCommand.Dispose()
+                objConnection.Dispose()
+
+            Catch ex As Exception
+                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            End Try
+
+            Return Users
+
+        End Function
+
+        ''' <summary>
+        ''' Enables a disabled account, or disables an enabled one.
+        ''' </summary>
+        Public Shared Sub ToggleAccountStatus(ByVal UserID As String)
+            ExecuteNonQuery("UPDATE [UserAccounts] SET Enabled = CASE Enabled WHEN 1 THEN 0 ELSE 1 END WHERE (UserID = ?)", UserID)
+        End Sub
+
+        ''' <summary>
+        ''' Clears the account's acceptance of the User Acceptance Policy, or every account's when
+        ''' UserID is "".
+        ''' </summary>
+        Public Shared Sub ResetAcceptedUAP(ByVal UserID As String)
+            ExecuteNonQuery("UPDATE [UserAccounts] SET UAPAcceptedOn = NULL WHERE (? = '') OR (UserID = ?)", UserID, UserID)
+        End Sub
+
+        ''' <summary>
+        ''' Deletes the account and the rows that name it, and audits the deletion.
+        ''' </summary>
+        Public Shared Sub DeleteUserAccount(ByVal UserID As String, ByVal FirstName As String, ByVal Surname As String)
+
+            For Each TableName As String In New String() {"SecurityGroupsMembership", "PasswordListsACL", "SecurityAdmins", "GridSettings", "UserAccounts"}
+                ExecuteNonQuery("DELETE FROM [" & TableName & "] WHERE (UserID = ?)", UserID)
+            Next
+
+            Audit.AddAuditing("User Account Deleted", HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") deleted the user account " & FirstName & " " & Surname & " (" & UserID & ").", 0, 0)
+
+        End Sub
+
+        ''' <summary>
+        ''' Runs one statement, binding the values to its "?" placeholders in order.
+        ''' </summary>
+        Private Shared Sub ExecuteNonQuery(ByVal SQLQuery As String, ByVal ParamArray Values() As Object)
+
+            Try
+
+                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection.Open()
+                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                For Each Value As Object In Values
+                    objOleDbCommand.Parameters.AddWithValue("Value", Value)
+                Next
+                objOleDbCommand.ExecuteNonQuery()
+                objOleDbCommand.Dispose()
+                objConnection.Dispose()
+
+            Catch ex As Exception
+                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            End Try
+
+        End Sub
+
+    End Class
+
+End Namespace
