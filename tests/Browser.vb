@@ -26,16 +26,18 @@ Public Class Browser
 
     ''' <summary>
     ''' Posts the form with __EVENTTARGET and __EVENTARGUMENT set, and each name/value pair of Fields
-    ''' changed or added.
+    ''' changed or added (a name given twice posts both values).
     ''' </summary>
     Public Function PostBack(ByVal Target As String, ByVal Argument As String, ParamArray Fields() As String) As Browser
         Dim Form As Dictionary(Of String, String) = FormFields()
         Form("__EVENTTARGET") = Target
         Form("__EVENTARGUMENT") = Argument
+        Dim Posted As New List(Of KeyValuePair(Of String, String))
         For i As Integer = 0 To Fields.Length - 1 Step 2
-            Form(Fields(i)) = Fields(i + 1)
+            Form.Remove(Fields(i))
+            Posted.Add(New KeyValuePair(Of String, String)(Fields(i), Fields(i + 1)))
         Next
-        Return Take(Client.PostAsync(Site.Url & PagePath, New FormUrlEncodedContent(Form)).Result)
+        Return Take(Client.PostAsync(Site.Url & PagePath, New FormUrlEncodedContent(Form.Concat(Posted))).Result)
     End Function
 
     ''' <summary>
@@ -86,6 +88,13 @@ Public Class Browser
             End If
         Next
         Return Form
+    End Function
+
+    ''' <summary>
+    ''' The UserIDs of the grid's rows, in order.
+    ''' </summary>
+    Public Function Accounts() As String()
+        Return Regex.Matches(Html, "name=""RadGrid1\$sel"" value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
     End Function
 
     Private Shared Function Attribute(ByVal Tag As String, ByVal Name As String) As String

@@ -21,7 +21,7 @@ Public Class OpeningTests
 
         Assert.Equal(200, CInt(Page.Response.StatusCode))
         Assert.Contains(".BaseColor { background-color: #1ba1e2;", Page.Html)
-        Assert.Equal(10, Regex.Matches(Page.Html, "name=""RadGrid1\$sel""").Count)
+        Assert.Equal(10, Page.Accounts().Length)
         Dim Carol As String = Flat(Page.Row("carol"))
         Assert.Matches(">carol</a>", Carol)
         Assert.Contains("<td>Carol</td><td>Smith</td><td>Internal</td>", Carol)
@@ -133,13 +133,13 @@ Public Class OpeningTests
         Assert.NotEqual("", Page.Row("user12"))
 
         Page.Click("UserID").Click("UserID ▲")
-        Assert.Equal("boss", Regex.Match(Page.Html, "name=""RadGrid1\$sel"" value=""([^""]*)""").Groups(1).Value)
+        Assert.Equal("boss", Page.Accounts()(0))
 
         Page.PostBack("RadGrid1$ctl00$f$FT4", "", "RadGrid1$ctl00$f$FT4", "SMI")
-        Assert.Equal({"carol", "erin"}, Regex.Matches(Page.Html, "name=""RadGrid1\$sel"" value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).OrderBy(Function(v) v))
+        Assert.Equal({"erin", "carol"}, Page.Accounts())
 
         Page.PostBack("RadGrid1$ctl00$f$FT4", "", "RadGrid1$ctl00$f$FT4", "nomatch")
-        Assert.Equal(0, Regex.Matches(Page.Html, "name=""RadGrid1\$sel""").Count)
+        Assert.Empty(Page.Accounts())
     End Sub
 
 End Class

@@ -53,7 +53,8 @@ Public Class Site
     Public Sub Reset(Optional ByVal ExtraSQL As String = "")
         Dim NewDb As String = Path.Combine(WebRoot, "App_Data", "new.db")
         File.WriteAllText(NewDb & ".sql", String.Join(vbLf, Directory.GetFiles(Path.Combine(Root, "src", "App_Data"), "*.sql").Select(AddressOf File.ReadAllText)) & vbLf & File.ReadAllText(DataFile) & vbLf & ExtraSQL)
-        Run("bash", "-c ""sqlite3 '" & NewDb & "' < '" & NewDb & ".sql' && mv '" & NewDb & "' '" & Path.Combine(WebRoot, "App_Data", "App.db") & "'""")
+        Dim Db As String = Path.Combine(WebRoot, "App_Data", "App.db")
+        Run("bash", "-c ""sqlite3 '" & NewDb & "' < '" & NewDb & ".sql' && rm -f '" & Db & "-wal' '" & Db & "-shm' && mv '" & NewDb & "' '" & Db & "'""")
     End Sub
 
     ''' <summary>

@@ -26,4 +26,4 @@ INSERT INTO PasswordLists (PasswordListID, PasswordList, Folder) VALUES
 (1, 'Servers', 0), (2, 'Network', 0), (3, 'Folder A', 1);
 
 INSERT INTO PasswordListsACL (PasswordListID, UserID, SecurityGroupID) VALUES
-(1, 'carol', NULL), (2, NULL, 2), (3, 'carol', NULL), (1, 'dave', NULL);
+(1, 'carol', NULL), (2, NULL, 2), (3, 'carol', NULL), (1, 'dave', NULL), (1, 'boss', NULL);

@@ -12,7 +12,7 @@ Public Class OleDbConnection
 
     ' Drops the OLE DB "Provider=...;" and keeps the rest. SQLite expands |DataDirectory| itself.
     Public Sub New(connectionString As String)
-        Connection = New SqliteConnection(Regex.Replace(connectionString, "Provider=[^;]*;", "", RegexOptions.IgnoreCase))
+        Connection = New SqliteConnection(Regex.Replace(connectionString, "Provider=[^;]*;", "", RegexOptions.IgnoreCase) & WriteAheadLog)
     End Sub
 
     Public Sub Open()

@@ -18,7 +18,11 @@ Public Class SqlDataSource
     End Function
 
     Private Sub RewriteSql(sender As Object, e As SqlDataSourceSelectingEventArgs) Handles MyBase.Selecting
-        If ProviderName = "System.Data.SqlClient" Then e.Command.CommandText = ToSqlite(e.Command.CommandText)
+        If ProviderName = "System.Data.SqlClient" Then
+            e.Command.CommandText = ToSqlite(e.Command.CommandText)
+            ' The view keeps one connection for all its selects, so the setting is added once.
+            If Not e.Command.Connection.ConnectionString.Contains(WriteAheadLog) Then e.Command.Connection.ConnectionString &= WriteAheadLog
+        End If
     End Sub
 
 End Class

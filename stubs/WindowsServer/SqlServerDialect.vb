@@ -4,6 +4,11 @@ Imports System.Text.RegularExpressions
 
 Friend Module SqlServerDialect
 
+    ' Added to each connection string: with write-ahead logging one connection can write while
+    ' another still reads, as on SQL Server, where the page queues emails inside its read loops.
+    ' Without it every connection would also switch the file back to SQLite's default journal.
+    Friend Const WriteAheadLog As String = ";Journal Mode=WAL"
+
     ' A + next to a string literal is SQL Server string concatenation, which SQLite writes ||.
     ' Literals are matched whole so that a + inside one is left alone. Nothing else is rewritten.
     Function ToSqlite(sql As String) As String
