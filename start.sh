@@ -9,7 +9,7 @@ http=${2:-8080}
 fcgi=${3:-9000}
 data=${4:-$here/stubs/WindowsServer/startdata.sql}
 
-rm -f "$root/App_Data/App.db"
+rm -f "$root/App_Data/App.db" "$root/App_Data/App.db-wal" "$root/App_Data/App.db-shm"
 cat "$here"/src/App_Data/*.sql "$data" | sqlite3 "$root/App_Data/App.db"
 
 run=$(mktemp -d)
