@@ -70,6 +70,29 @@ Namespace Passwordstate
         End Sub
 
         ''' <summary>
+        ''' Runs one statement, binding the values to its "?" placeholders in order.
+        ''' </summary>
+        Friend Shared Sub ExecuteNonQuery(ByVal SQLQuery As String, ByVal ParamArray Values() As Object)
+
+            Try
+
+                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection.Open()
+                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                For Each Value As Object In Values
+                    objOleDbCommand.Parameters.AddWithValue("Value", Value)
+                Next
+                objOleDbCommand.ExecuteNonQuery()
+                objOleDbCommand.Dispose()
+                objConnection.Dispose()
+
+            Catch ex As Exception
+                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            End Try
+
+        End Sub
+
+        ''' <summary>
         ''' Writes the table to Output as CSV: a header row of column names, then each row, quoted where
         ''' CSV needs it, with dates in DateFormat. As a download it goes out as an attachment named
         ''' after the table, and the response then ends so that nothing of the page follows. The page

@@ -13,26 +13,7 @@ Namespace Passwordstate
         ''' empty, and they have no behaviour here.
         ''' </summary>
         Public Shared Sub QueueEmail(ByVal EmailType As String, ByVal UserID As String, ByVal EmailAddress As String, ByVal FirstName As String, ByVal Text1 As String, ByVal Text2 As String, ByVal Text3 As String, ByVal Text4 As String, ByVal Text5 As String, ByVal Body As String, ByVal Text6 As String, ByVal Text7 As String)
-
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("INSERT INTO EmailQueue (EmailType, UserID, EmailAddress, FirstName, Body, DateQueued) VALUES (?, ?, ?, ?, ?, ?)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("EmailType", EmailType)
-                objOleDbCommand.Parameters.AddWithValue("UserID", UserID)
-                objOleDbCommand.Parameters.AddWithValue("EmailAddress", EmailAddress)
-                objOleDbCommand.Parameters.AddWithValue("FirstName", FirstName)
-                objOleDbCommand.Parameters.AddWithValue("Body", Body)
-                objOleDbCommand.Parameters.AddWithValue("DateQueued", DateTime.Now)
-                objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
-
+            Common.ExecuteNonQuery("INSERT INTO EmailQueue (EmailType, UserID, EmailAddress, FirstName, Body, DateQueued) VALUES (?, ?, ?, ?, ?, ?)", EmailType, UserID, EmailAddress, FirstName, Body, DateTime.Now)
         End Sub
 
         ''' <summary>

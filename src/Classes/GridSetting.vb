@@ -49,29 +49,8 @@ Namespace Passwordstate
         ''' </summary>
         Public Shared Sub SaveGridSettings(ByVal GridName As String, ByVal ScreenResolution As String, ByVal Grid As RadGrid, ByVal PageSize As String)
 
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("DELETE FROM GridSettings WHERE (UserID = ?) AND (GridName = ?) AND (ScreenResolution = ?)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("UserID", HttpContext.Current.Session("UserID") & "")
-                objOleDbCommand.Parameters.AddWithValue("GridName", GridName)
-                objOleDbCommand.Parameters.AddWithValue("ScreenResolution", ScreenResolution & "")
-                objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-
-                objOleDbCommand = New OleDbCommand("INSERT INTO GridSettings (UserID, GridName, ScreenResolution, PageSize) VALUES (?, ?, ?, ?)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("UserID", HttpContext.Current.Session("UserID") & "")
-                objOleDbCommand.Parameters.AddWithValue("GridName", GridName)
-                objOleDbCommand.Parameters.AddWithValue("ScreenResolution", ScreenResolution & "")
-                objOleDbCommand.Parameters.AddWithValue("PageSize", CInt(PageSize))
-                objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
+            Common.ExecuteNonQuery("DELETE FROM GridSettings WHERE (UserID = ?) AND (GridName = ?) AND (ScreenResolution = ?)", HttpContext.Current.Session("UserID") & "", GridName, ScreenResolution & "")
+            Common.ExecuteNonQuery("INSERT INTO GridSettings (UserID, GridName, ScreenResolution, PageSize) VALUES (?, ?, ?, ?)", HttpContext.Current.Session("UserID") & "", GridName, ScreenResolution & "", CInt(PageSize))
 
         End Sub
 

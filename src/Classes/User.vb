@@ -45,7 +45,7 @@ Namespace Passwordstate
         ''' Enables a disabled account, or disables an enabled one.
         ''' </summary>
         Public Shared Sub ToggleAccountStatus(ByVal UserID As String)
-            ExecuteNonQuery("UPDATE [UserAccounts] SET Enabled = CASE Enabled WHEN 1 THEN 0 ELSE 1 END WHERE (UserID = ?)", UserID)
+            Common.ExecuteNonQuery("UPDATE [UserAccounts] SET Enabled = CASE Enabled WHEN 1 THEN 0 ELSE 1 END WHERE (UserID = ?)", UserID)
         End Sub
 
         ''' <summary>
@@ -53,7 +53,7 @@ Namespace Passwordstate
         ''' UserID is "".
         ''' </summary>
         Public Shared Sub ResetAcceptedUAP(ByVal UserID As String)
-            ExecuteNonQuery("UPDATE [UserAccounts] SET UAPAcceptedOn = NULL WHERE (? = '') OR (UserID = ?)", UserID, UserID)
+            Common.ExecuteNonQuery("UPDATE [UserAccounts] SET UAPAcceptedOn = NULL WHERE (? = '') OR (UserID = ?)", UserID, UserID)
         End Sub
 
         ''' <summary>
@@ -62,33 +62,10 @@ Namespace Passwordstate
         Public Shared Sub DeleteUserAccount(ByVal UserID As String, ByVal FirstName As String, ByVal Surname As String)
 
             For Each TableName As String In New String() {"SecurityGroupsMembership", "PasswordListsACL", "SecurityAdmins", "GridSettings", "UserAccounts"}
-                ExecuteNonQuery("DELETE FROM [" & TableName & "] WHERE (UserID = ?)", UserID)
+                Common.ExecuteNonQuery("DELETE FROM [" & TableName & "] WHERE (UserID = ?)", UserID)
             Next
 
             Audit.AddAuditing("User Account Deleted", HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") deleted the user account " & FirstName & " " & Surname & " (" & UserID & ").", 0, 0)
-
-        End Sub
-
-        ''' <summary>
-        ''' Runs one statement, binding the values to its "?" placeholders in order.
-        ''' </summary>
-        Private Shared Sub ExecuteNonQuery(ByVal SQLQuery As String, ByVal ParamArray Values() As Object)
-
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
-                For Each Value As Object In Values
-                    objOleDbCommand.Parameters.AddWithValue("Value", Value)
-                Next
-                objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
 
         End Sub
 
