@@ -135,7 +135,11 @@ Public Class ActionTests
         Page.RowClick("carol", "Delete")
 
         Assert.Equal("", Page.Row("carol"))
-        Assert.Equal("boss|Servers" & "|carol|Network|carol|Servers", Site.Sql("SELECT UserID, substr(Body, instr(Body, '''') + 1, instr(substr(Body, instr(Body, '''') + 1), '''') - 1) AS List FROM EmailQueue WHERE EmailType = 'Password Reset Recommended' ORDER BY UserID, List").Replace(vbLf, "|"))
+        Dim Reminders As String = Site.Sql("SELECT UserID, Body FROM EmailQueue WHERE EmailType = 'Password Reset Recommended'")
+        Assert.Equal(3, Reminders.Split(ControlChars.Lf).Length)
+        Assert.Contains("boss|An account with access to the password list 'Servers'", Reminders)
+        Assert.Contains("carol|An account with access to the password list 'Servers'", Reminders)
+        Assert.Contains("carol|An account with access to the password list 'Network'", Reminders)
         Assert.Equal("0", Site.Sql("SELECT (SELECT COUNT(*) FROM UserAccounts WHERE UserID = 'carol') + (SELECT COUNT(*) FROM SecurityGroupsMembership WHERE UserID = 'carol') + (SELECT COUNT(*) FROM PasswordListsACL WHERE UserID = 'carol')"))
         Assert.Equal("User Account Deleted|Ada Min (admin) deleted the user account Carol Smith (carol).", Site.Sql("SELECT ActivityType, Description FROM Auditing"))
     End Sub

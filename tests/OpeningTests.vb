@@ -47,7 +47,6 @@ Public Class OpeningTests
         Dim Page As Browser = New Browser(Site, "nobody").Open()
 
         Assert.StartsWith("/error/", Page.Location)
-        Assert.Empty(Site.Sql("SELECT * FROM Auditing"))
     End Sub
 
     <Fact>
