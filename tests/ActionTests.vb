@@ -120,6 +120,17 @@ Public Class ActionTests
     End Sub
 
     <Fact>
+    Public Sub Impersonate_AnAccountWithCapitals_SwitchesTheSessionWhateverTheCase()
+        Site.Reset("INSERT INTO UserAccounts (UserID, FirstName, Surname) VALUES ('Mixed', 'Max', 'Case'); INSERT INTO SecurityAdmins (Role, UserID) VALUES ('PS User Accounts', 'Mixed');")
+        Dim Admin As Browser = New Browser(Site, "ADMIN").Open()
+
+        Admin.RowClick("Mixed", "Impersonate Users Account").Open()
+
+        Assert.Equal("", Admin.Location)
+        Assert.Matches("rmDisabled(?:(?!</li>).)*>Delete<", Admin.Row("Mixed"))
+    End Sub
+
+    <Fact>
     Public Sub Impersonate_UnderFormsAuthenticationWithTheTemplateOff_SendsNoEmail()
         Site.Reset("UPDATE SystemSettings SET FormsBasedAuthentication = 1; UPDATE EmailTemplates SET Enabled = 0;")
         Dim Admin As Browser = New Browser(Site, "admin").Open()

@@ -1,5 +1,6 @@
 -- Schema of the tables that the User Accounts page and its classes use, with the default
 -- settings and email template rows. Plain SQL with SQL Server's type names, run with sqlite3.
+-- UserIDs compare and sort without regard to case, as on SQL Server.
 
 CREATE TABLE SystemSettings (
     SystemSettingsID INTEGER PRIMARY KEY,
@@ -22,7 +23,7 @@ INSERT INTO EmailTemplates (EmailType) VALUES ('Welcome Email');
 INSERT INTO EmailTemplates (EmailType) VALUES ('Password Reset Recommended');
 
 CREATE TABLE UserAccounts (
-    UserID nvarchar(255) NOT NULL PRIMARY KEY,
+    UserID nvarchar(255) NOT NULL COLLATE NOCASE PRIMARY KEY,
     FirstName nvarchar(100) NOT NULL DEFAULT '',
     Surname nvarchar(100) NOT NULL DEFAULT '',
     EmailAddress nvarchar(255) NOT NULL DEFAULT '',
@@ -47,14 +48,14 @@ CREATE TABLE SecurityGroups (
 
 CREATE TABLE SecurityGroupsMembership (
     SecurityGroupID int NOT NULL,
-    UserID nvarchar(255) NOT NULL
+    UserID nvarchar(255) NOT NULL COLLATE NOCASE
 );
 
 -- A role is held by an account (UserID) or by the members of a security group (SecurityGroupID).
 CREATE TABLE SecurityAdmins (
     SecurityAdminID INTEGER PRIMARY KEY,
     Role nvarchar(100) NOT NULL,
-    UserID nvarchar(255) NULL,
+    UserID nvarchar(255) NULL COLLATE NOCASE,
     SecurityGroupID int NULL
 );
 
@@ -69,7 +70,7 @@ CREATE TABLE PasswordLists (
 CREATE TABLE PasswordListsACL (
     PasswordListsACLID INTEGER PRIMARY KEY,
     PasswordListID int NOT NULL,
-    UserID nvarchar(255) NULL,
+    UserID nvarchar(255) NULL COLLATE NOCASE,
     SecurityGroupID int NULL
 );
 
@@ -82,7 +83,7 @@ CREATE TABLE Auditing (
     AuditingID INTEGER PRIMARY KEY,
     ActivityType nvarchar(100) NOT NULL,
     Description nvarchar(4000) NOT NULL,
-    UserID nvarchar(255) NOT NULL,
+    UserID nvarchar(255) NOT NULL COLLATE NOCASE,
     PasswordListID int NOT NULL,
     PasswordID int NOT NULL,
     DateTime datetime NOT NULL
@@ -91,7 +92,7 @@ CREATE TABLE Auditing (
 CREATE TABLE EmailQueue (
     EmailQueueID INTEGER PRIMARY KEY,
     EmailType nvarchar(100) NOT NULL,
-    UserID nvarchar(255) NOT NULL,
+    UserID nvarchar(255) NOT NULL COLLATE NOCASE,
     EmailAddress nvarchar(255) NOT NULL,
     FirstName nvarchar(100) NOT NULL,
     Body nvarchar(4000) NOT NULL,
@@ -109,7 +110,7 @@ CREATE TABLE DebugInfo (
 -- PageSize 0 means paging off.
 CREATE TABLE GridSettings (
     GridSettingsID INTEGER PRIMARY KEY,
-    UserID nvarchar(255) NOT NULL,
+    UserID nvarchar(255) NOT NULL COLLATE NOCASE,
     GridName nvarchar(100) NOT NULL,
     ScreenResolution nvarchar(20) NOT NULL,
     PageSize int NOT NULL
