@@ -1,4 +1,4 @@
-Imports System.Configuration
+Imports System.Data
 Imports System.Web
 Imports Passwordstate
 
@@ -13,34 +13,16 @@ Namespace ASP
 
         Protected Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
 
-            Try
+            For Each Row As DataRow In Common.QueryTable("SELECT CultureInfo, FormsBasedAuthentication, PassiveNode FROM SystemSettings").Rows
+                Session("CultureInfo") = Row("CultureInfo").ToString
+                Session("FormsBasedAuthentication") = CBool(Row("FormsBasedAuthentication"))
+                Session("PassiveNode") = CBool(Row("PassiveNode"))
+            Next
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-
-                Dim objOleDbCommand As New OleDbCommand("SELECT CultureInfo, FormsBasedAuthentication, PassiveNode FROM SystemSettings", objConnection)
-                Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
-                If objDataReader.Read() Then
-                    Session("CultureInfo") = objDataReader("CultureInfo").ToString
-                    Session("FormsBasedAuthentication") = CBool(objDataReader("FormsBasedAuthentication"))
-                    Session("PassiveNode") = CBool(objDataReader("PassiveNode"))
-                End If
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-
-                ' Each email template's Enabled flag is kept under the template's name.
-                objOleDbCommand = New OleDbCommand("SELECT EmailType, Enabled FROM EmailTemplates", objConnection)
-                objDataReader = objOleDbCommand.ExecuteReader()
-                Do While objDataReader.Read()
-                    Session(objDataReader("EmailType").ToString) = CBool(objDataReader("Enabled"))
-                Loop
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
+            ' Each email template's Enabled flag is kept under the template's name.
+            For Each Row As DataRow In Common.QueryTable("SELECT EmailType, Enabled FROM EmailTemplates").Rows
+                Session(Row("EmailType").ToString) = CBool(Row("Enabled"))
+            Next
 
             If Session("FormsBasedAuthentication") = True Then
                 Authenticate.AuthenticateUser(User.Identity.Name, "", False)

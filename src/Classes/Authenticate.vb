@@ -1,4 +1,4 @@
-Imports System.Configuration
+Imports System.Data
 Imports System.Web
 
 Namespace Passwordstate
@@ -33,34 +33,17 @@ Namespace Passwordstate
         ''' </summary>
         Private Shared Function QueryUserDetails(ByVal UserID As String) As Boolean
 
-            Dim Found As Boolean = False
+            Dim Rows As DataTable = Common.QueryTable("SELECT UserID, FirstName, Surname, EmailAddress, UserCultureInfo FROM [UserAccounts] WHERE (UserID = ?) AND (Enabled = 1)", UserID)
 
-            Try
+            For Each Row As DataRow In Rows.Rows
+                HttpContext.Current.Session("UserID") = Row("UserID").ToString
+                HttpContext.Current.Session("FirstName") = Row("FirstName").ToString
+                HttpContext.Current.Session("Surname") = Row("Surname").ToString
+                HttpContext.Current.Session("EmailAddress") = Row("EmailAddress").ToString
+                HttpContext.Current.Session("UserCultureInfo") = Row("UserCultureInfo").ToString
+            Next
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("SELECT UserID, FirstName, Surname, EmailAddress, UserCultureInfo FROM [UserAccounts] WHERE (UserID = ?) AND (Enabled = 1)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("UserID", UserID)
-                Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
-
-                If objDataReader.Read() Then
-                    HttpContext.Current.Session("UserID") = objDataReader("UserID").ToString
-                    HttpContext.Current.Session("FirstName") = objDataReader("FirstName").ToString
-                    HttpContext.Current.Session("Surname") = objDataReader("Surname").ToString
-                    HttpContext.Current.Session("EmailAddress") = objDataReader("EmailAddress").ToString
-                    HttpContext.Current.Session("UserCultureInfo") = objDataReader("UserCultureInfo").ToString
-                    Found = True
-                End If
-
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
-
-            Return Found
+            Return Rows.Rows.Count > 0
 
         End Function
 

@@ -93,6 +93,36 @@ Namespace Passwordstate
         End Sub
 
         ''' <summary>
+        ''' The rows that one query returns, binding the values to its "?" placeholders in order. No
+        ''' rows when the query fails.
+        ''' </summary>
+        Friend Shared Function QueryTable(ByVal SQLQuery As String, ByVal ParamArray Values() As Object) As DataTable
+
+            Dim Rows As New DataTable
+
+            Try
+
+                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection.Open()
+                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                For Each Value As Object In Values
+                    objOleDbCommand.Parameters.AddWithValue("Value", Value)
+                Next
+                Dim objDataAdapter As New OleDbDataAdapter(objOleDbCommand)
+                objDataAdapter.Fill(Rows)
+                objDataAdapter.Dispose()
+                objOleDbCommand.Dispose()
+                objConnection.Dispose()
+
+            Catch ex As Exception
+                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            End Try
+
+            Return Rows
+
+        End Function
+
+        ''' <summary>
         ''' Writes the table to Output as CSV: a header row of column names, then each row, quoted where
         ''' CSV needs it, with dates in DateFormat. As a download it goes out as an attachment named
         ''' after the table, and the response then ends so that nothing of the page follows. The page

@@ -1,4 +1,4 @@
-Imports System.Configuration
+Imports System.Data
 Imports System.Web
 
 Namespace Passwordstate
@@ -61,29 +61,11 @@ Namespace Passwordstate
 
             Dim Recipients As New List(Of String())
 
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
-                For Each Value As Object In Values
-                    objOleDbCommand.Parameters.AddWithValue("Value", Value)
-                Next
-                Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
-
-                Do While objDataReader.Read()
-                    If objDataReader("EmailAddress").ToString <> "" Then
-                        Recipients.Add(New String() {objDataReader("UserID").ToString, objDataReader("FirstName").ToString, objDataReader("EmailAddress").ToString})
-                    End If
-                Loop
-
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
+            For Each Row As DataRow In Common.QueryTable(SQLQuery, Values).Rows
+                If Row("EmailAddress").ToString <> "" Then
+                    Recipients.Add(New String() {Row("UserID").ToString, Row("FirstName").ToString, Row("EmailAddress").ToString})
+                End If
+            Next
 
             Return Recipients
 

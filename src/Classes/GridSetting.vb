@@ -1,4 +1,4 @@
-Imports System.Configuration
+Imports System.Data
 Imports System.Web
 Imports Telerik.Web.UI
 
@@ -15,32 +15,14 @@ Namespace Passwordstate
         ''' </summary>
         Public Shared Sub LoadGridSettings(ByVal GridName As String, ByVal ScreenResolution As String, ByVal Grid As RadGrid)
 
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("SELECT PageSize FROM GridSettings WHERE (UserID = ?) AND (GridName = ?) AND (ScreenResolution = ?)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("UserID", HttpContext.Current.Session("UserID") & "")
-                objOleDbCommand.Parameters.AddWithValue("GridName", GridName)
-                objOleDbCommand.Parameters.AddWithValue("ScreenResolution", ScreenResolution & "")
-                Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
-
-                If objDataReader.Read() Then
-                    If objDataReader("PageSize") = 0 Then
-                        Grid.AllowPaging = False
-                    Else
-                        Grid.AllowPaging = True
-                        Grid.PageSize = objDataReader("PageSize")
-                    End If
+            For Each Row As DataRow In Common.QueryTable("SELECT PageSize FROM GridSettings WHERE (UserID = ?) AND (GridName = ?) AND (ScreenResolution = ?)", HttpContext.Current.Session("UserID") & "", GridName, ScreenResolution & "").Rows
+                If Row("PageSize") = 0 Then
+                    Grid.AllowPaging = False
+                Else
+                    Grid.AllowPaging = True
+                    Grid.PageSize = Row("PageSize")
                 End If
-
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
+            Next
 
         End Sub
 

@@ -1,4 +1,4 @@
-Imports System.Configuration
+Imports System.Data
 Imports System.Web
 
 Namespace Passwordstate
@@ -34,31 +34,14 @@ Namespace Passwordstate
         ''' </summary>
         Private Shared Function QueryLicenseCounts(ByRef NoLicenses As Integer, ByRef NoUsers As Integer) As Boolean
 
-            Dim Found As Boolean = False
+            Dim Rows As DataTable = Common.QueryTable("SELECT NoLicenses, (SELECT COUNT(*) FROM UserAccounts) AS NoUsers FROM Licenses WHERE (LicenseType = ?)", "Client Access Licenses")
 
-            Try
+            For Each Row As DataRow In Rows.Rows
+                NoLicenses = Row("NoLicenses")
+                NoUsers = Row("NoUsers")
+            Next
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("SELECT NoLicenses, (SELECT COUNT(*) FROM UserAccounts) AS NoUsers FROM Licenses WHERE (LicenseType = ?)", objConnection)
-                objOleDbCommand.Parameters.AddWithValue("LicenseType", "Client Access Licenses")
-                Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
-
-                If objDataReader.Read() Then
-                    NoLicenses = objDataReader("NoLicenses")
-                    NoUsers = objDataReader("NoUsers")
-                    Found = True
-                End If
-
-                objDataReader.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
-
-            Return Found
+            Return Rows.Rows.Count > 0
 
         End Function
 

@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports System.Data
 Imports System.Web
 
@@ -15,28 +14,12 @@ Namespace Passwordstate
         ''' </summary>
         Public Shared Function QueryUsers(ByVal Filter As String) As DataTable
 
-            Dim Users As New DataTable("UserAccounts")
+            Dim SQLQuery As String = "SELECT UserID, FirstName, Surname, SiteLocation, EmailAddress, Department, Office, "
+            SQLQuery += "LastLoginDate, DateCreated, UAPAcceptedOn, Enabled, ExpiryType, ExpiryDate "
+            SQLQuery += "FROM [UserAccounts] ORDER BY UserID"
 
-            Try
-
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                objConnection.Open()
-
-                Dim SQLQuery As String = "SELECT UserID, FirstName, Surname, SiteLocation, EmailAddress, Department, Office, "
-                SQLQuery += "LastLoginDate, DateCreated, UAPAcceptedOn, Enabled, ExpiryType, ExpiryDate "
-                SQLQuery += "FROM [UserAccounts] ORDER BY UserID"
-
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
-                Dim objDataAdapter As New OleDbDataAdapter(objOleDbCommand)
-                objDataAdapter.Fill(Users)
-                objDataAdapter.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
-
-            Catch ex As Exception
-                Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
-            End Try
-
+            Dim Users As DataTable = Common.QueryTable(SQLQuery)
+            Users.TableName = "UserAccounts"
             Return Users
 
         End Function
