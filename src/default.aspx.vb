@@ -142,15 +142,16 @@ Public Class admin_users_default
         Dim ErrorLogString As String = ""
         Dim SQLQuery As String = ""
         
+        'We need to execute an SQL statement
+        Dim objConnection As OleDbConnection = Nothing
+        'We need to define an SQL command object
+        Dim objOleDbCommand As OleDbCommand = Nothing
+        'Will contain data returned by the SQL Statement
+        Dim objDataReader As OleDbDataReader = Nothing
 
         Try
 
-            'We need to execute an SQL statement
-            Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            'We need to define an SQL command object
-            Dim objOleDbCommand As OleDbCommand
-            'Will contain data returned by the SQL Statement
-            Dim objDataReader As OleDbDataReader
+            objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
             'Open the database connection
             objConnection.Open()
 
@@ -171,10 +172,6 @@ Public Class admin_users_default
 
             End If
 
-            objDataReader.Dispose()
-            objOleDbCommand.Dispose()
-            objConnection.Dispose()
-
 
         Catch ex As Exception
 
@@ -191,6 +188,13 @@ Public Class admin_users_default
                 HttpContext.Current.Session("stacktrace") = ex.StackTrace.ToString
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
             End If
+
+        Finally
+
+            ' Released on the error path too, so the connection goes back to the pool.
+            If objDataReader IsNot Nothing Then objDataReader.Dispose()
+            If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+            If objConnection IsNot Nothing Then objConnection.Dispose()
 
         End Try
 
@@ -319,15 +323,16 @@ Public Class admin_users_default
         Dim ErrorLogString As String = ""
         Dim SQLQuery As String = ""
         Dim PasswordListID As Integer = 0
+        'We need to define an SQL command object
+        Dim objOleDbCommand As OleDbCommand = Nothing
+        'We need to execute an SQL statement
+        Dim objConnection As OleDbConnection = Nothing
+        'Will contain data returned by the SQL Statement
+        Dim objDataReader As OleDbDataReader = Nothing
 
         Try
 
-            'We need to define an SQL command object
-            Dim objOleDbCommand As OleDbCommand
-            'We need to execute an SQL statement
-            Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            'Will contain data returned by the SQL Statement
-            Dim objDataReader As OleDbDataReader
+            objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
 
             'We need to define an SQL command object
             objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
@@ -366,14 +371,13 @@ Public Class admin_users_default
 
             End If
 
-            objDataReader.Dispose()
-            objOleDbCommand.Dispose()
-            objConnection.Dispose()
-
         Catch ex As Exception
 
             If ex.Message = "RedirectException" Then
 
+                If ErrorRedirectString.ToString = "" Then
+                    ErrorRedirectString = "/error/dataintegrityerror.aspx?method=" & HttpContext.Current.Server.UrlEncode(System.Reflection.MethodBase.GetCurrentMethod().Name)
+                End If
                 HttpContext.Current.Response.Redirect(ErrorRedirectString, True)
 
             Else
@@ -381,6 +385,13 @@ Public Class admin_users_default
                 HttpContext.Current.Session("stacktrace") = ex.StackTrace.ToString
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
             End If
+
+        Finally
+
+            ' Released on the error path too, so the connection goes back to the pool.
+            If objDataReader IsNot Nothing Then objDataReader.Dispose()
+            If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+            If objConnection IsNot Nothing Then objConnection.Dispose()
 
         End Try
 
@@ -634,11 +645,14 @@ Public Class admin_users_default
         Dim ErrorLogString As String = ""
         Dim EmailAddress As String = ""
         Dim SQLQuery As String = ""
+        Dim objConnection As OleDbConnection = Nothing
+        Dim objOleDbCommand As OleDbCommand = Nothing
+        Dim objDataReader As OleDbDataReader = Nothing
 
         Try
 
             ' Open connection to the database
-            Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+            objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
             objConnection.Open()
 
             SQLQuery = "SELECT UserAccounts.UserID, UserAccounts.FirstName, UserAccounts.EmailAddress "
@@ -659,9 +673,9 @@ Public Class admin_users_default
             SQLQuery += "INNER JOIN [SecurityGroupsMembership] ON SecurityGroups.SecurityGroupID = SecurityGroupsMembership.SecurityGroupID "
             SQLQuery += "INNER JOIN [UserAccounts] ON UserAccounts.UserID = SecurityGroupsMembership.UserID "
 
-            Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+            objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
             objOleDbCommand.Parameters.AddWithValue("UserID", UserID)
-            Dim objDataReader As OleDbDataReader = objOleDbCommand.ExecuteReader()
+            objDataReader = objOleDbCommand.ExecuteReader()
 
             If objDataReader.HasRows = True Then
 
@@ -687,10 +701,6 @@ Public Class admin_users_default
 
             End If
 
-            objDataReader.Dispose()
-            objOleDbCommand.Dispose()
-            objConnection.Dispose()
-
         Catch ex As Exception
 
             If ex.Message = "RedirectException" Or ex.Message = "Padding is invalid and cannot be removed." Then
@@ -703,6 +713,13 @@ Public Class admin_users_default
                 HttpContext.Current.Session("stacktrace") = ex.StackTrace.ToString
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
             End If
+
+        Finally
+
+            ' Released on the error path too, so the connection goes back to the pool.
+            If objDataReader IsNot Nothing Then objDataReader.Dispose()
+            If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+            If objConnection IsNot Nothing Then objConnection.Dispose()
 
         End Try
 
