@@ -28,17 +28,21 @@ Namespace Passwordstate
 
             Dim BaseColor As String = ""
 
+            Dim objConnection As OleDbConnection = Nothing
+            Dim objOleDbCommand As OleDbCommand = Nothing
+
             Try
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("SELECT BaseColor FROM SystemSettings", objConnection)
+                objOleDbCommand = New OleDbCommand("SELECT BaseColor FROM SystemSettings", objConnection)
                 BaseColor = objOleDbCommand.ExecuteScalar().ToString
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
 
             Catch ex As Exception
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            Finally
+                If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+                If objConnection IsNot Nothing Then objConnection.Dispose()
             End Try
 
             Return "<style type=""text/css"">.BaseColor { background-color: " & HttpUtility.HtmlEncode(BaseColor) & "; color: #ffffff; }</style>"
@@ -50,21 +54,25 @@ Namespace Passwordstate
         ''' </summary>
         Public Shared Sub AddDebugInfoData(ByVal Category As String, ByVal Details As String, ByVal Type As String)
 
+            Dim objConnection As OleDbConnection = Nothing
+            Dim objOleDbCommand As OleDbCommand = Nothing
+
             Try
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand("INSERT INTO DebugInfo (Category, Details, Type, DateTime) VALUES (?, ?, ?, ?)", objConnection)
+                objOleDbCommand = New OleDbCommand("INSERT INTO DebugInfo (Category, Details, Type, DateTime) VALUES (?, ?, ?, ?)", objConnection)
                 objOleDbCommand.Parameters.AddWithValue("Category", Category)
                 objOleDbCommand.Parameters.AddWithValue("Details", Details)
                 objOleDbCommand.Parameters.AddWithValue("Type", Type)
                 objOleDbCommand.Parameters.AddWithValue("DateTime", DateTime.Now)
                 objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
 
             Catch ex As Exception
                 ' A failure of the log itself has nowhere else to be logged.
+            Finally
+                If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+                If objConnection IsNot Nothing Then objConnection.Dispose()
             End Try
 
         End Sub
@@ -74,20 +82,24 @@ Namespace Passwordstate
         ''' </summary>
         Friend Shared Sub ExecuteNonQuery(ByVal SQLQuery As String, ByVal ParamArray Values() As Object)
 
+            Dim objConnection As OleDbConnection = Nothing
+            Dim objOleDbCommand As OleDbCommand = Nothing
+
             Try
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
                 For Each Value As Object In Values
                     objOleDbCommand.Parameters.AddWithValue("Value", Value)
                 Next
                 objOleDbCommand.ExecuteNonQuery()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
 
             Catch ex As Exception
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            Finally
+                If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+                If objConnection IsNot Nothing Then objConnection.Dispose()
             End Try
 
         End Sub
@@ -100,22 +112,27 @@ Namespace Passwordstate
 
             Dim Rows As New DataTable
 
+            Dim objConnection As OleDbConnection = Nothing
+            Dim objOleDbCommand As OleDbCommand = Nothing
+            Dim objDataAdapter As OleDbDataAdapter = Nothing
+
             Try
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 objConnection.Open()
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
                 For Each Value As Object In Values
                     objOleDbCommand.Parameters.AddWithValue("Value", Value)
                 Next
-                Dim objDataAdapter As New OleDbDataAdapter(objOleDbCommand)
+                objDataAdapter = New OleDbDataAdapter(objOleDbCommand)
                 objDataAdapter.Fill(Rows)
-                objDataAdapter.Dispose()
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
 
             Catch ex As Exception
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            Finally
+                If objDataAdapter IsNot Nothing Then objDataAdapter.Dispose()
+                If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+                If objConnection IsNot Nothing Then objConnection.Dispose()
             End Try
 
             Return Rows

@@ -15,25 +15,29 @@ Namespace Passwordstate
 
             Dim HasRole As Boolean = False
 
+            Dim objConnection As OleDbConnection = Nothing
+            Dim objOleDbCommand As OleDbCommand = Nothing
+
             Try
 
-                Dim objConnection As New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                objConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 objConnection.Open()
 
                 Dim SQLQuery As String = "SELECT COUNT(*) FROM [SecurityAdmins] "
                 SQLQuery += "WHERE (Role = ?) AND ((UserID = ?) OR SecurityGroupID IN "
                 SQLQuery += "(SELECT SecurityGroupID FROM [SecurityGroupsMembership] WHERE (UserID = ?)))"
 
-                Dim objOleDbCommand As New OleDbCommand(SQLQuery, objConnection)
+                objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
                 objOleDbCommand.Parameters.AddWithValue("Role", Role)
                 objOleDbCommand.Parameters.AddWithValue("UserID", HttpContext.Current.Session("UserID") & "")
                 objOleDbCommand.Parameters.AddWithValue("UserID", HttpContext.Current.Session("UserID") & "")
                 HasRole = objOleDbCommand.ExecuteScalar() > 0
-                objOleDbCommand.Dispose()
-                objConnection.Dispose()
 
             Catch ex As Exception
                 Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            Finally
+                If objOleDbCommand IsNot Nothing Then objOleDbCommand.Dispose()
+                If objConnection IsNot Nothing Then objConnection.Dispose()
             End Try
 
             Return HasRole
