@@ -155,11 +155,11 @@ Public Class admin_users_default
             'Open the database connection
             objConnection.Open()
 
-            Dim SqlQuery2 As String = "SELECT NoLicenses "
-            SqlQuery2 += "FROM Licenses "
-            SqlQuery2 += "WHERE (LicenseType = 'Client Access Licenses')"
+            SQLQuery = "SELECT NoLicenses "
+            SQLQuery += "FROM Licenses "
+            SQLQuery += "WHERE (LicenseType = 'Client Access Licenses')"
 
-            objOleDbCommand = New OleDbCommand(SqlQuery2, objConnection)
+            objOleDbCommand = New OleDbCommand(SQLQuery, objConnection)
             objDataReader = objOleDbCommand.ExecuteReader()
 
             If objDataReader.HasRows = True Then
