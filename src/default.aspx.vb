@@ -442,7 +442,7 @@ Public Class admin_users_default
 
             If TypeOf e.Item Is GridDataItem Then
                 Dim item As GridDataItem = DirectCast(e.Item, GridDataItem)
-                Dim EcpiresAtImage As System.Web.UI.WebControls.Image = DirectCast(item("ExpiryType").FindControl("ExpiresAtImage"), System.Web.UI.WebControls.Image)
+                Dim ExpiresAtImage As System.Web.UI.WebControls.Image = DirectCast(item("ExpiryType").FindControl("ExpiresAtImage"), System.Web.UI.WebControls.Image)
                 ' An empty ExpiryType means the account has no expiry, and the tooltip is then
                 ' left unset. Otherwise ExpiryDate must convert with CDate.
                 If item.GetDataKeyValue("ExpiryType").ToString() <> "" Then
@@ -452,10 +452,10 @@ Public Class admin_users_default
                     ' example, en-US gives the format "{0:M/d/yyyy h:mm tt}".
                     If Session("UserCultureInfo").ToString() <> "" Then
                         Dim DateTimeFormatInfo As DateTimeFormatInfo = New CultureInfo(Session("UserCultureInfo").ToString(), False).DateTimeFormat
-                        EcpiresAtImage.ToolTip = "The users account will be " & item.GetDataKeyValue("ExpiryType").ToString() & " at " & String.Format("{0:" + DateTimeFormatInfo.ShortDatePattern + " " + DateTimeFormatInfo.ShortTimePattern + "}", CDate(item.GetDataKeyValue("ExpiryDate")))
+                        ExpiresAtImage.ToolTip = "The users account will be " & item.GetDataKeyValue("ExpiryType").ToString() & " at " & String.Format("{0:" + DateTimeFormatInfo.ShortDatePattern + " " + DateTimeFormatInfo.ShortTimePattern + "}", CDate(item.GetDataKeyValue("ExpiryDate")))
                     Else
                         Dim DateTimeFormatInfo As DateTimeFormatInfo = New CultureInfo(Session("CultureInfo").ToString(), False).DateTimeFormat
-                        EcpiresAtImage.ToolTip = "The users account will be " & item.GetDataKeyValue("ExpiryType").ToString() & " at " & String.Format("{0:" + DateTimeFormatInfo.ShortDatePattern + " " + DateTimeFormatInfo.ShortTimePattern + "}", CDate(item.GetDataKeyValue("ExpiryDate")))
+                        ExpiresAtImage.ToolTip = "The users account will be " & item.GetDataKeyValue("ExpiryType").ToString() & " at " & String.Format("{0:" + DateTimeFormatInfo.ShortDatePattern + " " + DateTimeFormatInfo.ShortTimePattern + "}", CDate(item.GetDataKeyValue("ExpiryDate")))
                     End If
 
                 End If
