@@ -21,7 +21,7 @@ Namespace ASP
         ''' </summary>
         Private Shared initialized As Boolean
         Private Shared stringResource As Object
-        Private Shared fileDependencies As Object
+        Private Shared wrappedFileDependencies As Object
 
         <DebuggerNonUserCode()>
         Public Sub New()
@@ -34,7 +34,7 @@ Namespace ASP
                 dependencies(1) = "~/admin/users/default.aspx.vb"
                 ' A change to either file invalidates this page type, so the next request picks up
                 ' the edit.
-                fileDependencies = GetWrappedFileDependencies(dependencies)
+                wrappedFileDependencies = GetWrappedFileDependencies(dependencies)
                 initialized = True
             End If
         End Sub
@@ -1923,7 +1923,7 @@ Namespace ASP
             ' delegates read their static text from it by offset.
             Me.SetStringResourcePointer(stringResource, 0)
             BuildControlTree(Me)
-            AddWrappedFileDependencies(fileDependencies)
+            AddWrappedFileDependencies(wrappedFileDependencies)
             ' Runs once the tree exists and turns on request validation. Form, query string and
             ' cookie values are checked the first time they are read, and a value that looks like
             ' markup throws HttpRequestValidationException.
