@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 9 to 26 of the User Accounts page: the links under the grid, the row menu, the bulk and
+''' The User Accounts page's actions: the links under the grid, the row menu, the bulk and
 ''' grid layout actions, and the AJAX request, as an administrator runs them.
 ''' </summary>
 <Collection("Site")>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1 to 8 of the User Accounts page: opening it, as each kind of account and setting sees it.
+''' Opening the User Accounts page, as each kind of account and setting sees it.
 ''' </summary>
 <Collection("Site")>
 Public Class OpeningTests
