@@ -405,12 +405,12 @@ Public Class admin_users_default
 
             ' Each of these fields must be listed in the table view's DataKeyNames, or the lookup
             ' fails.
-            Dim UserID As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString()
-            Dim FirstName As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("FirstName").ToString()
-            Dim Surname As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Surname").ToString()
-            Dim ExpiryDate As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ExpiryDate").ToString()
-            Dim ExpiryType As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ExpiryType").ToString()
-            Dim Enabled As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Enabled").ToString()
+            Dim UserID As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString()
+            Dim FirstName As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("FirstName").ToString()
+            Dim Surname As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Surname").ToString()
+            Dim ExpiryDate As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ExpiryDate").ToString()
+            Dim ExpiryType As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ExpiryType").ToString()
+            Dim Enabled As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Enabled").ToString()
 
             ' This order must match the indexes read in RadMenu1_ItemClick. For example, "jsmith",
             ' "John", "Smith", "", "", "True" packs into six parts with empty ExpiryDate and
